@@ -26,8 +26,7 @@ Public Class MainLoad
         ' An inactive or missing document leaves the previously tracked drawing in place.
         If Not e.Document.IsActive Then Return
 
-        Dim ThisDoc As Autodesk.AutoCAD.ApplicationServices.Document = e.Document
-        If Not setThisDrawing(ThisDoc) Then System.Diagnostics.Debug.Print("Error setting current document!")
+        If Not setThisDrawing(e.Document) Then System.Diagnostics.Debug.Print("Error setting current document!")
     End Sub
 
     Private Shared Function setThisDrawing(ByRef Doc As Document) As Boolean
@@ -105,8 +104,7 @@ Public Class MainLoad
             ' Each unhook step still runs if an earlier one fails.
             On Error Resume Next
 
-            Dim ThisDoc As Document = Nothing
-            setThisDrawing(ThisDoc)
+            setThisDrawing(Nothing)
 
             If Not (pDocManager Is Nothing) Then
                 ' Skipped if Initialize failed before the manager was stored.
